@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="true" CodeFile="OPConsultation.aspx.vb" Inherits="EMR_OPConsultation" %>
+<%@ Page Language="VB" AutoEventWireup="true" CodeBehind="OPConsultation.aspx.vb" Inherits="EMR_OPConsultation" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 

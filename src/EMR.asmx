@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="EMR.asmx.vb" Class="EMR" %>
