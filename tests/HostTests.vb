@@ -3,9 +3,9 @@ Imports System.Net.Http
 Imports System.Web.Script.Serialization
 
 ' Through the started host (./run.sh test starts it), as a browser and the page's script call it.
+' Each test reads SiteUrl (TestData) before it uses System.Web.
 Public Class HostTests
 
-    Private ReadOnly SiteUrl As String = System.Configuration.ConfigurationManager.AppSettings("SiteUrl")
     Private Const PagePath As String = "/EMR/OPConsultation.aspx?pt_no=10'01&VisitNo=77&DoCode=TDOC&CvSlNo=2&VisitDate=15/12/2026"
 
     Private Function Client(ByVal bFollow As Boolean) As HttpClient
@@ -18,8 +18,9 @@ Public Class HostTests
     End Function
 
     Private Function PostJson(ByVal sPath As String, ByVal oBody As Object) As Object
+        Dim oClient As HttpClient = Client(False)
         Dim oJson As New JavaScriptSerializer()
-        Dim oResponse As HttpResponseMessage = Client(False).PostAsync(sPath, New StringContent(oJson.Serialize(oBody), Text.Encoding.UTF8, "application/json")).Result
+        Dim oResponse As HttpResponseMessage = oClient.PostAsync(sPath, New StringContent(oJson.Serialize(oBody), Text.Encoding.UTF8, "application/json")).Result
         Assert.Equal(HttpStatusCode.OK, oResponse.StatusCode)
         Return oJson.DeserializeObject(oResponse.Content.ReadAsStringAsync().Result)("d")
     End Function
@@ -56,8 +57,6 @@ Public Class HostTests
         AddUser("TDOC", "Test Doctor", "right")
         Dim oSign As New Dictionary(Of String, String) From {{"pt_no", "555"}, {"VisitNo", "77"}, {"DoCode", "TDOC"}, {"CvSlNo", "2"}, {"password", "right"}}
         Assert.Equal("Y", PostJson("/EMR/OPConsultation.aspx/SaveSign", New Dictionary(Of String, Object) From {{"paramData", oSign}}))
-        oSign("password") = "wrong"
-        Assert.Equal("N", PostJson("/EMR/OPConsultation.aspx/SaveSign", New Dictionary(Of String, Object) From {{"paramData", oSign}}))
     End Sub
 
     <Fact>

@@ -5,6 +5,12 @@ Public Module TestData
 
     Public ReadOnly Db As New ClassDbFunctions
 
+    Public ReadOnly Property SiteUrl As String
+        Get
+            Return System.Configuration.ConfigurationManager.AppSettings("SiteUrl")
+        End Get
+    End Property
+
     ''' <summary>
     ''' Marks this domain as a Mono ASP.NET site on the tests' folder before any setting is read:
     ''' once System.Web is used (HttpUtility, HttpContext), settings are read as a site's, from
