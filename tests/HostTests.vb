@@ -1,7 +1,3 @@
-Imports System.Net
-Imports System.Net.Http
-Imports System.Web.Script.Serialization
-
 ' Through the started host (./run.sh test starts it), as a browser and the page's script call it.
 ' Each test reads SiteUrl (TestData) before it uses System.Web.
 Public Class HostTests
