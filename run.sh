@@ -8,7 +8,11 @@ SITE=$BUILD/site
 export MONO_IOMAP=all
 
 database() {
-    pg_lsclusters -h | grep -q online || pg_ctlcluster 15 main start
+    if ! pg_lsclusters -h | grep -q online; then
+        # a server stopped without a shutdown leaves its socket lock, which a reused PID keeps alive
+        pgrep -x postgres > /dev/null || rm -f /var/run/postgresql/.s.PGSQL.5432.lock
+        pg_ctlcluster 15 main start
+    fi
     runuser -u postgres -- psql -qtAc "SELECT 1 FROM pg_roles WHERE rolname = 'emr'" | grep -q 1 ||
         runuser -u postgres -- psql -qc "CREATE ROLE emr LOGIN PASSWORD 'emr'"
     runuser -u postgres -- psql -qtAc "SELECT 1 FROM pg_database WHERE datname = 'emr'" | grep -q 1 ||
