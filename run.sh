@@ -40,7 +40,7 @@ start() {
     mkdir -p "$BUILD/tmp"
     nginx -p "$BUILD/" -c "$ROOT/host/nginx.conf"
     for _ in $(seq 60); do
-        curl -s -o /dev/null http://127.0.0.1:8080/Script/Summary.js && return 0
+        curl -sf -o /dev/null http://127.0.0.1:8080/Script/Summary.js && return 0
         sleep 1
     done
     echo "the host did not answer; see $BUILD/fastcgi.log" >&2

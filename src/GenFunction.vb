@@ -10,7 +10,8 @@ Public Class GenFunction
     Public Sub CheckSession()
         Dim oContext As HttpContext = HttpContext.Current
         If Convert.ToString(oContext.Session("UserCode")) = "" Then
-            oContext.Response.Redirect("~/Login.aspx?ReturnUrl=" & HttpUtility.UrlEncode(oContext.Request.RawUrl))
+            oContext.Response.Redirect("~/Login.aspx?ReturnUrl=" & HttpUtility.UrlEncode(oContext.Request.RawUrl), False)
+            oContext.ApplicationInstance.CompleteRequest()
         End If
     End Sub
 

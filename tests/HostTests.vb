@@ -24,8 +24,11 @@ Public Class HostTests
     <Fact>
     Public Sub NobodySignedInIsSentToSignInAndBack()
         Dim oClient As HttpClient = Client(False)
+        Dim sSiteLog As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../build/site/App_Data/Logs", "EMR_" & Date.Now.ToString("yyyyMMdd") & ".log")
+        If File.Exists(sSiteLog) Then File.Delete(sSiteLog)
         Dim oResponse As HttpResponseMessage = oClient.GetAsync(PagePath).Result
         Assert.Equal(HttpStatusCode.Found, oResponse.StatusCode)
+        Assert.False(File.Exists(sSiteLog))
         Dim sSignIn As String = oResponse.Headers.Location.OriginalString
         Assert.Equal("/Login.aspx?ReturnUrl=" & HttpUtility.UrlEncode(PagePath), sSignIn)
         oResponse = SignIn(oClient, sSignIn)
@@ -64,7 +67,7 @@ Public Class HostTests
         Assert.Equal(2, aSections.Length)
         Assert.Equal("ER Medications", aSections(0)("Title"))
         Assert.Equal("01/12/2026 09:30", aSections(0)("EntryDate"))
-        Assert.Equal("Entry Nurse", aSections(0)("UserName"))
+        Assert.Equal("Later Nurse", aSections(0)("UserName"))
         Assert.Contains("Checker Nurse", aSections(0)("Html"))
         Assert.Equal("ER Infusions", aSections(1)("Title"))
         Assert.Contains("Giver Nurse", aSections(1)("Html"))

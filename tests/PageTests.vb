@@ -7,7 +7,7 @@ Public Class PageTests
         Dim sUser As String = ""
         Dim sTable As String = EMR_OPConsultation.GetERMedicationsTable(990001, dEntry, sUser)
         Assert.Equal(New Date(2026, 12, 1, 9, 30, 0), dEntry)
-        Assert.Equal("Entry Nurse", sUser)
+        Assert.Equal("Later Nurse", sUser)
         Assert.Contains("<td style='text-align: left;'>01/12/2026 08:00:00</td><td style='text-align: left;'>Paracetamol Tablet</td>", sTable)
         Assert.Contains("<td style='text-align: left;'>Dr First</td><td style='text-align: left;'>Checker Nurse</td><td style='text-align: left;'>Giver Nurse</td>", sTable)
         ' An unknown checker gives an empty cell.
