@@ -97,13 +97,13 @@ Partial Class EMR_OPConsultation
                 Dim dbp_check As Integer = If(Not IsDBNull(dtRow("DBP")) AndAlso (Val(dtRow("DBP")) > 0) _
                                 AndAlso (Val(dtRow("DBP_PANIC_MIN")) > 0 AndAlso Val(dtRow("DBP_PANIC_MAX")) > 0), 1, 0)
 
-                ' Integer Or makes the block run when either side qualifies. Once inside, all four
-                ' comparisons run on both sides, and any one that holds colours the whole reading
-                ' red. For example, SBP 150 against a range of 90 to 140, with DBP 80 in range,
-                ' still shows "150 / 80" in red.
+                ' Integer Or makes the block run when either side qualifies. Once inside, each
+                ' qualifying side is compared with its own bounds, and either one out of range
+                ' colours the whole reading red. For example, SBP 150 against a range of 90 to
+                ' 140, with DBP 80 in range, still shows "150 / 80" in red.
                 If (sbp_check Or dbp_check) Then
-                    If ((Val(dtRow("SBP")) < Val(dtRow("SBP_PANIC_MIN"))) Or (Val(dtRow("SBP")) > Val(dtRow("SBP_PANIC_MAX"))) _
-                        Or (Val(dtRow("DBP")) < Val(dtRow("DBP_PANIC_MIN"))) Or (Val(dtRow("DBP")) > Val(dtRow("DBP_PANIC_MAX")))) Then
+                    If ((sbp_check = 1 AndAlso ((Val(dtRow("SBP")) < Val(dtRow("SBP_PANIC_MIN"))) Or (Val(dtRow("SBP")) > Val(dtRow("SBP_PANIC_MAX"))))) _
+                        Or (dbp_check = 1 AndAlso ((Val(dtRow("DBP")) < Val(dtRow("DBP_PANIC_MIN"))) Or (Val(dtRow("DBP")) > Val(dtRow("DBP_PANIC_MAX")))))) Then
 
                         ' Whether the row appears depends on SBP alone. DBP is printed as stored
                         ' even when it is zero or empty.

@@ -22,7 +22,8 @@ Partial Class EMR_OPConsultation
             Dim dTb As New DataTable
             dTb = oPrDB.LoadERMedications(nOpnKey)
             If dTb.Rows.Count > 0 Then
-                _EntryDate = dTb.Compute("MAX(EditTime)", "")
+                Dim oMaxEditTime As Object = dTb.Compute("MAX(EditTime)", "")
+                If Not IsDBNull(oMaxEditTime) Then _EntryDate = oMaxEditTime
                 If Not IsDBNull(dTb.Rows(0).Item("USERNAME")) Then UserName = dTb.Rows(0).Item("USERNAME").ToString()
                 sTable = "<table width='100%' class='TableData FS11 TableDataHover' align='center' cellpadding='0' cellspacing='1'>"
                 sTable &= " <tr>"
@@ -45,35 +46,35 @@ Partial Class EMR_OPConsultation
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(drow("FullMedicineName")) Then
-                        sTable &= "<td style='text-align: left;'>" & StrConv(drow("FullMedicineName").ToString(), VbStrConv.ProperCase) & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(StrConv(drow("FullMedicineName").ToString(), VbStrConv.ProperCase)) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("OrderTime")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("OrderTime").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("OrderTime").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("Dosage")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("Dosage").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("Dosage").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(drow("UOM")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("UOM").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("UOM").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("Route")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("Route").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("Route").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(drow("OrderedDoc")) Then
-                        sTable &= "<td style='text-align: left;'>" & StrConv(drow("OrderedDoc").ToString(), VbStrConv.ProperCase) & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(StrConv(drow("OrderedDoc").ToString(), VbStrConv.ProperCase)) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
@@ -82,7 +83,7 @@ Partial Class EMR_OPConsultation
                     If Not IsDBNull(drow("CheckedBy")) Then
                         tbData = oUserProfileBLL.GetDatatable("A.US_CODE = '" & drow("CheckedBy").Trim().Replace("'", "''") & "'")
                         If tbData.Rows.Count > 0 Then
-                            sTable &= "<td style='text-align: left;'>" & tbData.Rows(0).Item("UserName").ToString() & "</td>"
+                            sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(tbData.Rows(0).Item("UserName").ToString()) & "</td>"
                         Else
                             sTable &= "<td>&nbsp;</td>"
                         End If
@@ -92,7 +93,7 @@ Partial Class EMR_OPConsultation
                     If Not IsDBNull(drow("GivenBy")) Then
                         tbData = oUserProfileBLL.GetDatatable("A.US_CODE = '" & drow("GivenBy").Trim().Replace("'", "''") & "'")
                         If tbData.Rows.Count > 0 Then
-                            sTable &= "<td style='text-align: left;'>" & tbData.Rows(0).Item("UserName").ToString() & "</td>"
+                            sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(tbData.Rows(0).Item("UserName").ToString()) & "</td>"
                         Else
                             sTable &= "<td>&nbsp;</td>"
                         End If
@@ -100,7 +101,7 @@ Partial Class EMR_OPConsultation
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(drow("GivenTime")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("GivenTime") & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("GivenTime").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
@@ -145,43 +146,43 @@ Partial Class EMR_OPConsultation
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(drow("FluidName")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("FluidName").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("FluidName").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("OrderTime")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("OrderTime").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("OrderTime").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("InfTime")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("InfTime").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("InfTime").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
 
                     If Not IsDBNull(drow("Additives")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("Additives").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("Additives").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("OrderedDRName")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("OrderedDRName").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("OrderedDRName").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(drow("StartTime")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("StartTime").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("StartTime").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(drow("EndTime")) Then
-                        sTable &= "<td style='text-align: left;'>" & drow("EndTime").ToString() & "</td>"
+                        sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(drow("EndTime").ToString()) & "</td>"
                     Else
                         sTable &= "<td>&nbsp;</td>"
                     End If
@@ -190,7 +191,7 @@ Partial Class EMR_OPConsultation
                     If Not IsDBNull(drow("GivenBy")) Then
                         tbData = oUserProfileBLL.GetDatatable("A.US_CODE = '" & drow("GivenBy").Trim().Replace("'", "''") & "'")
                         If tbData.Rows.Count > 0 Then
-                            sTable &= "<td style='text-align: left;'>" & tbData.Rows(0).Item("UserName").ToString() & "</td>"
+                            sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(tbData.Rows(0).Item("UserName").ToString()) & "</td>"
                         Else
                             sTable &= "<td>&nbsp;</td>"
                         End If
@@ -201,7 +202,7 @@ Partial Class EMR_OPConsultation
                     If Not IsDBNull(drow("CheckedBy")) Then
                         tbData = oUserProfileBLL.GetDatatable("A.US_CODE = '" & drow("CheckedBy").Trim().Replace("'", "''") & "'")
                         If tbData.Rows.Count > 0 Then
-                            sTable &= "<td style='text-align: left;'>" & tbData.Rows(0).Item("UserName").ToString() & "</td>"
+                            sTable &= "<td style='text-align: left;'>" & System.Web.HttpUtility.HtmlEncode(tbData.Rows(0).Item("UserName").ToString()) & "</td>"
                         Else
                             sTable &= "<td>&nbsp;</td>"
                         End If
@@ -241,7 +242,7 @@ Partial Class EMR_OPConsultation
         ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), Date.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
 
     End Sub
-    <WebMethod()>
+    <WebMethod(EnableSession:=True)>
     Public Shared Function CallPacsLink(ByVal paramdata As Dictionary(Of String, String)) As String
         Dim settingsBll As New SettingsBLL
         Dim oClsDbFunctions As New ClassDbFunctions
@@ -251,7 +252,8 @@ Partial Class EMR_OPConsultation
 
         Try
             oSettingValue = settingsBll.GetHospitalSettings
-            If oSettingValue.EnablePACSButton = True Then
+            ' The link can carry the PACS user and password, so only a signed-in session gets it.
+            If oSettingValue.EnablePACSButton = True AndAlso Convert.ToString(HttpContext.Current.Session("UserCode")) <> "" Then
                 If oSettingValue.PacsLink.Trim.Length > 0 Then
 
 

@@ -39,11 +39,11 @@ Partial Class EMR_OPConsultation
                 'Blood Pressure Start'
                 Dim bpFound As Integer = If((Not IsDBNull(dtRow("SBP"))) AndAlso Val(dtRow("SBP")) > 0 AndAlso Val(dtRow("SBP_PANIC_MIN")) > 0 AndAlso Val(dtRow("SBP_PANIC_MAX")) > 0, 1, 0)
                 ' Either reading passing its own check turns on the combined test below. That test
-                ' compares SBP and DBP against their own limits in a single condition.
+                ' compares each reading that passed against its own limits in a single condition.
                 Dim dbpFound As Integer = If((Not IsDBNull(dtRow("DBP"))) AndAlso Val(dtRow("DBP")) > 0 AndAlso Val(dtRow("DBP_PANIC_MIN")) > 0 AndAlso Val(dtRow("DBP_PANIC_MAX")) > 0, 1, 0)
 
                 If (bpFound Or dbpFound) Then
-                    If ((Val(dtRow("SBP")) < Val(dtRow("SBP_PANIC_MIN"))) Or (Val(dtRow("SBP")) > Val(dtRow("SBP_PANIC_MAX"))) Or (Val(dtRow("DBP")) < Val(dtRow("DBP_PANIC_MIN"))) Or (Val(dtRow("DBP")) > Val(dtRow("DBP_PANIC_MAX")))) Then
+                    If ((bpFound = 1 AndAlso ((Val(dtRow("SBP")) < Val(dtRow("SBP_PANIC_MIN"))) Or (Val(dtRow("SBP")) > Val(dtRow("SBP_PANIC_MAX"))))) Or (dbpFound = 1 AndAlso ((Val(dtRow("DBP")) < Val(dtRow("DBP_PANIC_MIN"))) Or (Val(dtRow("DBP")) > Val(dtRow("DBP_PANIC_MAX")))))) Then
                         ' Systolic and diastolic share one cell, for example "120 / 80". The cell
                         ' turns red when either side falls outside its range.
                         strData.AppendLine("<td class='TableData Hidevitalcol flagclass' style='text-align:center;color:red;'> " & If(Val(dtRow("SBP")) <> 0, dtRow("SBP") & " / " & dtRow("DBP") & "</td>", ""))

@@ -13,8 +13,8 @@ Public Class HostTests
             {"UserCode", "TDOC"}, {"UserName", "Dr O'Neil"}, {"HoCode", "H1"}})).Result
     End Function
 
-    Private Function PostJson(ByVal sPath As String, ByVal oBody As Object) As Object
-        Dim oClient As HttpClient = Client(False)
+    Private Function PostJson(ByVal sPath As String, ByVal oBody As Object, Optional ByVal oClient As HttpClient = Nothing) As Object
+        If oClient Is Nothing Then oClient = Client(False)
         Dim oJson As New JavaScriptSerializer()
         Dim oResponse As HttpResponseMessage = oClient.PostAsync(sPath, New StringContent(oJson.Serialize(oBody), Text.Encoding.UTF8, "application/json")).Result
         Assert.Equal(HttpStatusCode.OK, oResponse.StatusCode)
@@ -50,9 +50,20 @@ Public Class HostTests
 
     <Fact>
     Public Sub PageMethodsAnswerThePagesScript()
-        Dim oPacs As New Dictionary(Of String, Object) From {{"paramdata", New Dictionary(Of String, String) From {{"pt_no", "555"}}}}
+        Const sPacsPath As String = "/EMR/OPConsultation.aspx/CallPacsLink"
+        Dim oPacs As New Dictionary(Of String, Object) From {{"paramdata", New Dictionary(Of String, String) From {{"pt_no", "00555 "}}}}
+        Dim oSignedIn As HttpClient = Client(False)
+        SignIn(oSignedIn, "/Login.aspx")
         WithSettings("C", True, "http://localhost/pacs?", "Format-4",
-                     Sub() Assert.Contains("PatientID=555&amp;", PostJson("/EMR/OPConsultation.aspx/CallPacsLink", oPacs)))
+                     Sub()
+                         ' The link carries the PACS user and password: only a signed-in session gets it.
+                         Assert.Equal("N", PostJson(sPacsPath, oPacs))
+                         Assert.Contains("href='http://localhost/pacs?PatientID=555&amp;Username=viewer&amp;Password=secret'  target='_blank'", PostJson(sPacsPath, oPacs, oSignedIn))
+                     End Sub)
+        WithSettings("C", True, "/viewer/", "Format-1",
+                     Sub() Assert.StartsWith("<a href='/viewer/00555'  class='NewButton'", PostJson(sPacsPath, oPacs, oSignedIn)))
+        WithSettings("C", False, "http://localhost/pacs?", "Format-4",
+                     Sub() Assert.Equal("N", PostJson(sPacsPath, oPacs, oSignedIn)))
         AddUser("TDOC", "Test Doctor", "right")
         Dim oSign As New Dictionary(Of String, String) From {{"pt_no", "555"}, {"VisitNo", "77"}, {"DoCode", "TDOC"}, {"CvSlNo", "2"}, {"password", "right"}}
         Assert.Equal("Y", PostJson("/EMR/OPConsultation.aspx/SaveSign", New Dictionary(Of String, Object) From {{"paramData", oSign}}))

@@ -12,6 +12,8 @@ Public Class PageTests
         Assert.Contains("<td style='text-align: left;'>Dr First</td><td style='text-align: left;'>Checker Nurse</td><td style='text-align: left;'>Giver Nurse</td>", sTable)
         ' An unknown checker gives an empty cell.
         Assert.Contains("<td>&nbsp;</td><td style='text-align: left;'>Giver Nurse</td>", sTable)
+        ' Stored text is encoded.
+        Assert.Contains("<td style='text-align: left;'>Sodium Chloride &lt; 1%</td>", sTable)
         Assert.Equal("", EMR_OPConsultation.GetERMedicationsTable(990002))
     End Sub
 
@@ -21,18 +23,8 @@ Public Class PageTests
         Dim sTable As String = EMR_OPConsultation.GetERInfusionTable(990003)
         Assert.Contains("<td style='text-align: left;'>01/12/2026 10:00:00</td><td style='text-align: left;'>Normal Saline</td>", sTable)
         Assert.Contains("<td style='text-align: left;'>Giver Nurse</td><td style='text-align: left;'>Checker Nurse</td></tr>", sTable)
+        Assert.Contains("<td style='text-align: left;'>KCl &lt; 20 mmol</td>", sTable)
         Assert.Equal("", EMR_OPConsultation.GetERInfusionTable(990004))
-    End Sub
-
-    <Fact>
-    Public Sub PacsLinkFollowsFormatAndSwitch()
-        Dim oParams As New Dictionary(Of String, String) From {{"pt_no", "00123 "}}
-        WithSettings("C", True, "http://localhost/pacs?", "Format-4",
-                     Sub() Assert.Contains("href='http://localhost/pacs?PatientID=123&amp;Username=viewer&amp;Password=secret'  target='_blank'", EMR_OPConsultation.CallPacsLink(oParams)))
-        WithSettings("C", True, "/viewer/", "Format-1",
-                     Sub() Assert.StartsWith("<a href='/viewer/00123'  class='NewButton'", EMR_OPConsultation.CallPacsLink(oParams)))
-        WithSettings("C", False, "http://localhost/pacs?", "Format-4",
-                     Sub() Assert.Equal("N", EMR_OPConsultation.CallPacsLink(oParams)))
     End Sub
 
     <Fact>

@@ -49,9 +49,9 @@ Public Module TestData
         Const sMedication As String = "INSERT INTO ER_MEDICATION (OPN_KEY, EditTime, UserName, FullMedicineName, OrderTime, Dosage, UOM, Route, OrderedDoc, CheckedBy, GivenBy, GivenTime) " &
                                       "VALUES (@p0, @p1, @p2, @p3, '08:00', '500', 'mg', 'Oral', 'dr first', @p4, 'TGIV', '08:15')"
         Db.ExecuteNonQuery(sMedication, nOpnKey, New Date(2026, 12, 1, 8, 0, 0), "Entry Nurse", "PARACETAMOL TABLET", "TCHK")
-        Db.ExecuteNonQuery(sMedication, nOpnKey, New Date(2026, 12, 1, 9, 30, 0), "Later Nurse", "ondansetron", "NOBODY")
+        Db.ExecuteNonQuery(sMedication, nOpnKey, New Date(2026, 12, 1, 9, 30, 0), "Later Nurse", "sodium chloride < 1%", "NOBODY")
         Db.ExecuteNonQuery("INSERT INTO ER_INFUSION (OPN_KEY, EditTime, FluidName, OrderTime, InfTime, Additives, OrderedDRName, StartTime, EndTime, GivenBy, CheckedBy) " &
-                           "VALUES (@p0, @p1, 'Normal Saline', '10:00', '2 hrs', 'KCl', 'Dr Second', '10:05', '12:05', 'TGIV', 'TCHK')", nOpnKey, New Date(2026, 12, 1, 10, 0, 0))
+                           "VALUES (@p0, @p1, 'Normal Saline', '10:00', '2 hrs', 'KCl < 20 mmol', 'Dr Second', '10:05', '12:05', 'TGIV', 'TCHK')", nOpnKey, New Date(2026, 12, 1, 10, 0, 0))
     End Sub
 
     Private ReadOnly VitalColumns() As String = (

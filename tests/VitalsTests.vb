@@ -16,6 +16,11 @@ Public Class VitalsTests
         ' Either side of the blood pressure out of range colours the whole reading.
         Dim sBp As String = EMR_OPConsultation.EMRVitalswithPanicDataColorIndication(VitalsRow("SBP", "120", "SBP_PANIC_MIN", "90", "SBP_PANIC_MAX", "140", "DBP", "95", "DBP_PANIC_MIN", "60", "DBP_PANIC_MAX", "90"))
         Assert.Contains("<td style='color:red;'>  <b> 120 / 95 mm Hg </b>", sBp)
+
+        ' A side with no bounds is not compared, in both vitals functions.
+        Dim dBp As DataRow = VitalsRow("SBP", "120", "SBP_PANIC_MIN", "90", "SBP_PANIC_MAX", "140", "DBP", "80")
+        Assert.Contains("<td>  <b> 120 / 80 mm Hg </b>", EMR_OPConsultation.EMRVitalswithPanicDataColorIndication(dBp))
+        Assert.Contains("style='text-align:center'> 120 / 80</td>", EMR_OPConsultation.EMRIPVitalswithPanicDataColorIndication(dBp))
     End Sub
 
     <Fact>
