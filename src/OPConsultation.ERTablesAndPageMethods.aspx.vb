@@ -280,15 +280,15 @@ Partial Class EMR_OPConsultation
     <WebMethod()>
     Public Shared Function SaveSign(ByVal paramData As Dictionary(Of String, String)) As String
         Dim oBll As New OpConsultBLL
-        Dim sRetult As String = "N"
+        Dim sResult As String = "N"
         Try
-            sRetult = oBll.SaveSign(paramData("pt_no"), paramData("VisitNo"),
+            sResult = oBll.SaveSign(paramData("pt_no"), paramData("VisitNo"),
                                     paramData("DoCode"), paramData("CvSlNo"), paramData("password"))
-            Return sRetult
+            Return sResult
         Catch ex As Exception
             Dim oGenFunction As New GenFunction
             oGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex)
-            Return sRetult
+            Return sResult
         End Try
     End Function
 

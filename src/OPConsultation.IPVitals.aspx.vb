@@ -25,11 +25,11 @@ Partial Class EMR_OPConsultation
         Dim gn As New GenFunction
         Dim strData As New StringBuilder("")
         Try
-            Dim obj As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
-            Dim objBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
+            Dim _HospitalSetting As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+            Dim objSettingBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
             ' Hospital settings are read on every call, so building many rows repeats this lookup
             ' once per row. Only DefaultUnitOfTemp is used from them.
-            obj = objBLL.GetHospitalSettings
+            _HospitalSetting = objSettingBLL.GetHospitalSettings
 
             ' Each measured block colours a value only when the value and both of its panic limits
             ' are above zero. A limit of 0, or text that Val reads as 0, leaves that cell
@@ -37,13 +37,13 @@ Partial Class EMR_OPConsultation
             If Not dtRow Is Nothing Then
 
                 'Blood Pressure Start'
-                Dim bpFound As Integer = If((Not IsDBNull(dtRow("SBP"))) AndAlso Val(dtRow("SBP")) > 0 AndAlso Val(dtRow("SBP_PANIC_MIN")) > 0 AndAlso Val(dtRow("SBP_PANIC_MAX")) > 0, 1, 0)
+                Dim sbpFound As Integer = If((Not IsDBNull(dtRow("SBP"))) AndAlso Val(dtRow("SBP")) > 0 AndAlso Val(dtRow("SBP_PANIC_MIN")) > 0 AndAlso Val(dtRow("SBP_PANIC_MAX")) > 0, 1, 0)
                 ' Either reading passing its own check turns on the combined test below. That test
                 ' compares each reading that passed against its own limits in a single condition.
                 Dim dbpFound As Integer = If((Not IsDBNull(dtRow("DBP"))) AndAlso Val(dtRow("DBP")) > 0 AndAlso Val(dtRow("DBP_PANIC_MIN")) > 0 AndAlso Val(dtRow("DBP_PANIC_MAX")) > 0, 1, 0)
 
-                If (bpFound Or dbpFound) Then
-                    If ((bpFound = 1 AndAlso ((Val(dtRow("SBP")) < Val(dtRow("SBP_PANIC_MIN"))) Or (Val(dtRow("SBP")) > Val(dtRow("SBP_PANIC_MAX"))))) Or (dbpFound = 1 AndAlso ((Val(dtRow("DBP")) < Val(dtRow("DBP_PANIC_MIN"))) Or (Val(dtRow("DBP")) > Val(dtRow("DBP_PANIC_MAX")))))) Then
+                If (sbpFound Or dbpFound) Then
+                    If ((sbpFound = 1 AndAlso ((Val(dtRow("SBP")) < Val(dtRow("SBP_PANIC_MIN"))) Or (Val(dtRow("SBP")) > Val(dtRow("SBP_PANIC_MAX"))))) Or (dbpFound = 1 AndAlso ((Val(dtRow("DBP")) < Val(dtRow("DBP_PANIC_MIN"))) Or (Val(dtRow("DBP")) > Val(dtRow("DBP_PANIC_MAX")))))) Then
                         ' Systolic and diastolic share one cell, for example "120 / 80". The cell
                         ' turns red when either side falls outside its range.
                         strData.AppendLine("<td class='TableData Hidevitalcol flagclass' style='text-align:center;color:red;'> " & If(Val(dtRow("SBP")) <> 0, dtRow("SBP") & " / " & dtRow("DBP") & "</td>", ""))
@@ -70,7 +70,7 @@ Partial Class EMR_OPConsultation
                 'Pulse End'
 
                 'Temperature Start'
-                If obj.DefaultUnitOfTemp = "F" Then
+                If _HospitalSetting.DefaultUnitOfTemp = "F" Then
                     ' The hospital setting picks which column is shown. The same
                     ' TEMP_PANIC_MIN/MAX pair is compared against whichever column is chosen, so
                     ' the limits only make sense in the configured unit.
