@@ -16,10 +16,9 @@ Partial Class EMR_OPConsultation
         Dim oPrDB As New PrescriptionBLL
         Dim sTable As String
         sTable = ""
-        Dim oGenFunction As New GenFunction
 
         If nOpnKey > 0 Then
-            Dim dTb As New DataTable
+            Dim dTb As DataTable
             dTb = oPrDB.LoadERMedications(nOpnKey)
             If dTb.Rows.Count > 0 Then
                 Dim oMaxEditTime As Object = dTb.Compute("MAX(EditTime)", "")
@@ -79,7 +78,7 @@ Partial Class EMR_OPConsultation
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     Dim oUserProfileBLL = New UserProfileBLL
-                    Dim tbData As New DataTable
+                    Dim tbData As DataTable
                     If Not IsDBNull(drow("CheckedBy")) Then
                         tbData = oUserProfileBLL.GetDatatable("A.US_CODE = '" & drow("CheckedBy").Trim().Replace("'", "''") & "'")
                         If tbData.Rows.Count > 0 Then
@@ -118,9 +117,8 @@ Partial Class EMR_OPConsultation
         Dim oPrDB As New PrescriptionBLL
         Dim sTable As String
         sTable = ""
-        Dim oGenFunction As New GenFunction
         If nOpnKey > 0 Then
-            Dim dTb As New DataTable
+            Dim dTb As DataTable
             dTb = oPrDB.LoadERInfusions(nOpnKey)
             If dTb.Rows.Count > 0 Then
 
@@ -187,7 +185,7 @@ Partial Class EMR_OPConsultation
                         sTable &= "<td>&nbsp;</td>"
                     End If
                     Dim oUserProfileBLL = New UserProfileBLL
-                    Dim tbData As New DataTable
+                    Dim tbData As DataTable
                     If Not IsDBNull(drow("GivenBy")) Then
                         tbData = oUserProfileBLL.GetDatatable("A.US_CODE = '" & drow("GivenBy").Trim().Replace("'", "''") & "'")
                         If tbData.Rows.Count > 0 Then
@@ -245,8 +243,7 @@ Partial Class EMR_OPConsultation
     <WebMethod(EnableSession:=True)>
     Public Shared Function CallPacsLink(ByVal paramdata As Dictionary(Of String, String)) As String
         Dim settingsBll As New SettingsBLL
-        Dim oClsDbFunctions As New ClassDbFunctions
-        Dim oSettingValue As New HospitalSettingsDto
+        Dim oSettingValue As HospitalSettingsDto
         Dim sPacs As String = ""
         Dim sPacsResult As String = ""
 

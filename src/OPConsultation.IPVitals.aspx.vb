@@ -25,7 +25,7 @@ Partial Class EMR_OPConsultation
         Dim gn As New GenFunction
         Dim strData As New StringBuilder("")
         Try
-            Dim _HospitalSetting As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+            Dim _HospitalSetting As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
             Dim objSettingBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
             ' Hospital settings are read on every call, so building many rows repeats this lookup
             ' once per row. Only DefaultUnitOfTemp is used from them.

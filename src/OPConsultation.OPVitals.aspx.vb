@@ -34,7 +34,7 @@ Partial Class EMR_OPConsultation
         Dim _GenFun As New GenFunction
         Dim sb As New System.Text.StringBuilder
         Try
-            Dim _HospitalSetting As HospitalSettingsDto = New HospitalSettingsDto()
+            Dim _HospitalSetting As HospitalSettingsDto
             Dim objSettingBLL As SettingsBLL = New SettingsBLL()
             ' Settings are read on every call. Only DefaultUnitOfTemp is used here, for the
             ' temperature suffix.

@@ -2,9 +2,6 @@ Partial Public Class EMR_OPConsultation
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
-    Public Sub New()
-    End Sub
-
     '''<summary>
     '''hdnChanged control.
     '''</summary>
